@@ -1,0 +1,141 @@
+Imports RegionalCodeLibrary.Database
+Imports RegionalCodeLibrary.NET
+
+Public Class MainForm
+
+    Private gNetInformation As New NetInformation
+    Private gQueryTable As ExcelQueryTable
+    Private WithEvents gUpdateDatabase As New UpdateDatabase
+
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+
+        If Not CheckNetworkIsAvailable() Then Return
+
+        ShowMessage("正在下载数据信息...")
+        gNetInformation.DownloadInformationsFromNet()
+        With ComboBox1
+            .DataSource = gNetInformation.UpdateInformationsTable
+            .DisplayMember = "LastDate"
+        End With
+        ShowMessage("")
+    End Sub
+
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+
+        Dim lstrAddress As String
+        If String.IsNullOrEmpty(ComboBox1.Text) Then Return
+        If Not CheckNetworkIsAvailable() Then Return
+        ' Excel is started only once and reused; ClearEnvironment sets this back to Nothing, so
+        ' the next load starts it again.
+        If gQueryTable Is Nothing Then
+            ShowMessage("正在启动Excel...")
+            gQueryTable = New ExcelQueryTable
+        End If
+        ' The combo box shows LastDate, but the download uses the Address column of the same row.
+        lstrAddress = DirectCast(ComboBox1.SelectedItem, DataRowView).Row("Address").ToString
+        ShowMessage(String.Format("正在下载{0}数据...", ComboBox1.Text))
+        DataGridView1.DataSource = gQueryTable.Query(lstrAddress)
+        ShowMessage(String.Format("{0}共有数据{1}项", ComboBox1.Text, DataGridView1.RowCount))
+
+    End Sub
+
+    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
+        ClearEnvironment()
+    End Sub
+
+    Private Function CheckNetworkIsAvailable() As Boolean
+        Dim lblError As Boolean = False
+        With My.Computer.Network
+            lblError = .IsAvailable
+            If Not lblError Then
+                ShowMessage("本地连接无效")
+                Return lblError
+            End If
+            lblError = .Ping("www.stats.gov.cn")
+            If Not lblError Then
+                ShowMessage(String.Format("本机没有连接Internet或发布网址{0}无效", "http://www.stats.gov.cn/tjbz/xzqhdm/"))
+            End If
+            Return lblError
+        End With
+    End Function
+
+    Private Sub ShowMessage(ByVal msg As String)
+        ' An empty message puts the label back to the idle text.
+        If msg = "" Then msg = "待命"
+        Label1.Text = String.Format("消息:{0}", msg)
+        ' Repaints at once, because long network and Excel calls follow without returning to the
+        ' message loop.
+        Label1.Refresh()
+    End Sub
+
+    Private Sub MainForm_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        ClearEnvironment()
+    End Sub
+
+    Private Sub ClearEnvironment()
+        ' Excel and the database updater are released only if Excel was started. A second call
+        ' does nothing.
+        If gQueryTable Is Nothing Then Return
+        gQueryTable.Close()
+        gQueryTable = Nothing
+        gUpdateDatabase.Dispose()
+    End Sub
+
+    Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
+        '更新到数据库
+        Dim lblDatatable As DataTable
+        Dim lstrTableName As String
+
+        If DataGridView1.DataSource Is Nothing Then Return
+        lblDatatable = DirectCast(DataGridView1.DataSource, DataTable)
+        ' The displayed date text becomes the table name passed to Import.
+        lstrTableName = ComboBox1.Text
+        ShowMessage(String.Format("开始更新{0}数据到数据库...", lstrTableName))
+        With gUpdateDatabase
+            .OpenConnection()
+            .Import(lblDatatable, lstrTableName)
+            .CloseConnection()
+        End With
+        ShowMessage("")
+    End Sub
+
+    Private Sub gUpdateDatabase_UpdateCompleted(ByVal sender As Object, ByVal msg As String) Handles gUpdateDatabase.UpdateCompleted
+        ShowMessage(msg)
+        ' Lets pending window messages run so the new label text shows while work is still on the
+        ' UI thread.
+        Application.DoEvents()
+    End Sub
+
+    Private Sub ComboBox1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBox1.SelectedIndexChanged
+        DataGridView1.DataSource = Nothing
+    End Sub
+
+    Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button5.Click
+        Dim lintCount As Integer
+
+        ' Reloads the date list, so every published table is processed, not just the ones already
+        ' listed. One connection is then shared by all imports.
+        Button1.PerformClick()
+        gUpdateDatabase.OpenConnection()
+        ' Walks the list from the last item to the first.
+        For lintCount = ComboBox1.Items.Count - 1 To 0 Step -1
+            ' Setting SelectedIndex fires SelectedIndexChanged, which clears the grid, so Button2
+            ' must reload it before DataSource is read below.
+            ComboBox1.SelectedIndex = lintCount
+            Me.Refresh()
+            Button2.PerformClick()
+            Me.Refresh()
+            Dim lblDatatable As DataTable
+            Dim lstrTableName As String
+            lblDatatable = DirectCast(DataGridView1.DataSource, DataTable)
+            lstrTableName = ComboBox1.Text
+            ShowMessage(String.Format("开始更新{0}数据到数据库...", lstrTableName))
+            gUpdateDatabase.Import(lblDatatable, lstrTableName)
+            ShowMessage("")
+            Me.Refresh()
+            System.Threading.Thread.Sleep(1000)
+        Next
+
+        gUpdateDatabase.CloseConnection()
+    End Sub
+End Class

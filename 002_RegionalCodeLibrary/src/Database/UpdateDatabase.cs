@@ -1,0 +1,130 @@
+using System.Data;
+using System.Data.SqlClient;
+using System.Diagnostics;
+using System.Runtime.CompilerServices;
+
+namespace RegionalCodeLibrary.Database
+{
+    /// <summary>
+    /// Imports division-code rows through one reused stored-procedure command. Call OpenConnection
+    /// before Import and Dispose when done.
+    /// </summary>
+    public class UpdateDatabase
+    {
+        public delegate void UpdateCompletedEventHandler(object sender, string msg);
+        private UpdateCompletedEventHandler UpdateCompletedEvent;
+
+        /// <summary>
+        /// Subscribe and unsubscribe are synchronized on the instance. The event is raised once per
+        /// imported record, with a null sender.
+        /// </summary>
+        public event UpdateCompletedEventHandler UpdateCompleted
+        {
+            [MethodImpl(MethodImplOptions.Synchronized)]
+            [DebuggerNonUserCode()]
+            add
+            {
+                UpdateCompletedEvent += value;
+            }
+            
+            [MethodImpl(MethodImplOptions.Synchronized)]
+            [DebuggerNonUserCode()]
+            remove
+            {
+                UpdateCompletedEvent -= value;
+            }
+        }
+
+        /// <summary>
+        /// Built once in the constructor. Every record reuses this command, so one instance must
+        /// not import from two threads at once.
+        /// </summary>
+        private SqlCommand gCommand;
+
+        public UpdateDatabase()
+        {
+            gCommand = GetCommand();
+        }
+
+        /// <summary>
+        /// Does nothing if the connection is already open, so repeated calls are harmless.
+        /// </summary>
+        public void OpenConnection()
+        {
+            SqlConnection __conn = gCommand.Connection;
+            if (!(__conn.State == ConnectionState.Open))
+                __conn.Open();
+            __conn = null;
+        }
+
+        public void CloseConnection()
+        {
+            SqlConnection __conn = gCommand.Connection;
+            if (__conn.State == ConnectionState.Open)
+                __conn.Close();
+            __conn = null;
+        }
+
+        /// <summary>
+        /// The table must have "Code" and "Name" columns. The same lastdate is stamped on every
+        /// row, and an empty table imports nothing.
+        /// </summary>
+        public void Import(DataTable table, string lastdate)
+        {
+            foreach (DataRow __item in table.Rows)
+            {
+                string __code = __item["Code"].ToString();
+                string __name = __item["Name"].ToString();
+                ImportRecord(__code, __name, lastdate);
+            }
+        }
+
+        private void ImportRecord(string code, string name, string lastdate)
+        {
+            SqlCommand __command = gCommand;
+            // Values longer than a parameter's declared size are cut to fit by the provider: 6
+            // characters for the code, 100 for the name.
+            __command.Parameters["@区划码"].Value = code;
+            __command.Parameters["@名称"].Value = name;
+            __command.Parameters["@起始日期"].Value = lastdate;
+            // Throws if OpenConnection was not called first. An exception stops Import part-way,
+            // and rows already sent stay in the database.
+            __command.ExecuteNonQuery();
+            __command = null;
+
+            // Copy the delegate first, so an unsubscribe between the null check and the call
+            // cannot leave a null handler.
+            UpdateCompletedEventHandler __handler = UpdateCompletedEvent;
+            if (__handler != null)
+                __handler(null, string.Format("已处理 区划码:{0} 名称:{1}", code, name));
+        }
+
+        private SqlCommand GetCommand()
+        {
+            SqlCommand __command = new SqlCommand();
+            {
+                var withBlock = __command;
+                withBlock.Connection = new SqlConnection(Constant.CONNECTIONSTRING);
+                withBlock.CommandText = Constant.PROCEDURE_ADDRECORD;
+                withBlock.CommandType = CommandType.StoredProcedure;
+                withBlock.Parameters.Add("@区划码", SqlDbType.NChar, 6);
+                withBlock.Parameters.Add("@名称", SqlDbType.NVarChar, 100);
+                // Eight characters matches the yyyyMMdd dates produced by NetInformation, e.g.
+                // 20091231.
+                withBlock.Parameters.Add("@起始日期", SqlDbType.NChar, 8);
+            }
+            return __command;
+        }
+
+        /// <summary>
+        /// Closes before disposing. The instance is unusable afterwards because gCommand is null.
+        /// </summary>
+        public void Dispose()
+        {
+            CloseConnection();
+            gCommand.Connection.Dispose();
+            gCommand.Dispose();
+            gCommand = null;
+        }
+    }
+}
