@@ -59,6 +59,8 @@ namespace RegionalCodeLibrary.NET
         {
             NetUpdateInformationItem __item;
             NetUpdateItem[] __items = GetNetUpdateItems();
+            // Starts empty on every call, so each published page is listed once.
+            gNetUpdateInformations = new NetUpdateInformationItem[0];
             // 去掉一级统计、及数据未上传的第一条
             Regex __r = new Regex(@"(?<date>2.*日)");
             // The last two matched links are never processed. For example, 5 links give indices 0
@@ -72,8 +74,6 @@ namespace RegionalCodeLibrary.NET
                 __item.LastDate = Conversions.ToDate(__r.Match(item.Content).Value).ToString("yyyyMMdd");
                 AppendItem(__item, ref gNetUpdateInformations);
             }
-            // The public table is rebuilt from the full array, so a second call also includes
-            // items appended by the first.
             gUpdateInformationsTable = GetUpdateInformationsTable();
         }
 
