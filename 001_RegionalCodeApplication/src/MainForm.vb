@@ -35,7 +35,7 @@ Public Class MainForm
         lstrAddress = DirectCast(ComboBox1.SelectedItem, DataRowView).Row("Address").ToString
         ShowMessage(String.Format("正在下载{0}数据...", ComboBox1.Text))
         DataGridView1.DataSource = gQueryTable.Query(lstrAddress)
-        ShowMessage(String.Format("{0}共有数据{1}项", ComboBox1.Text, DataGridView1.RowCount))
+        ShowMessage(String.Format("{0}共有数据{1}项", ComboBox1.Text, DirectCast(DataGridView1.DataSource, DataTable).Rows.Count))
 
     End Sub
 
