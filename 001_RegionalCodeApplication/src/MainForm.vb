@@ -74,11 +74,12 @@ Public Class MainForm
 
     Private Sub ClearEnvironment()
         ' Excel and the database updater are released only if Excel was started. A second call
-        ' does nothing.
+        ' does nothing. A fresh updater takes the released one's place, so the database jobs go on.
         If gQueryTable Is Nothing Then Return
         gQueryTable.Close()
         gQueryTable = Nothing
         gUpdateDatabase.Dispose()
+        gUpdateDatabase = New UpdateDatabase
     End Sub
 
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
