@@ -94,8 +94,11 @@ Public Class MainForm
         ShowMessage(String.Format("开始更新{0}数据到数据库...", lstrTableName))
         With gUpdateDatabase
             .OpenConnection()
-            .Import(lblDatatable, lstrTableName)
-            .CloseConnection()
+            Try
+                .Import(lblDatatable, lstrTableName)
+            Finally
+                .CloseConnection()
+            End Try
         End With
         ShowMessage("")
     End Sub
@@ -118,25 +121,29 @@ Public Class MainForm
         ' listed. One connection is then shared by all imports.
         Button1.PerformClick()
         gUpdateDatabase.OpenConnection()
-        ' Walks the list from the last item to the first.
-        For lintCount = ComboBox1.Items.Count - 1 To 0 Step -1
-            ' Setting SelectedIndex fires SelectedIndexChanged, which clears the grid, so Button2
-            ' must reload it before DataSource is read below.
-            ComboBox1.SelectedIndex = lintCount
-            Me.Refresh()
-            Button2.PerformClick()
-            Me.Refresh()
-            Dim lblDatatable As DataTable
-            Dim lstrTableName As String
-            lblDatatable = DirectCast(DataGridView1.DataSource, DataTable)
-            lstrTableName = ComboBox1.Text
-            ShowMessage(String.Format("开始更新{0}数据到数据库...", lstrTableName))
-            gUpdateDatabase.Import(lblDatatable, lstrTableName)
-            ShowMessage("")
-            Me.Refresh()
-            System.Threading.Thread.Sleep(1000)
-        Next
-
-        gUpdateDatabase.CloseConnection()
+        Try
+            ' Walks the list from the last item to the first.
+            For lintCount = ComboBox1.Items.Count - 1 To 0 Step -1
+                ' Setting SelectedIndex fires SelectedIndexChanged, which clears the grid, so Button2
+                ' must reload it before DataSource is read below. When its network check fails, it
+                ' loads nothing and the update stops, leaving its message on the label.
+                ComboBox1.SelectedIndex = lintCount
+                Me.Refresh()
+                Button2.PerformClick()
+                If DataGridView1.DataSource Is Nothing Then Exit For
+                Me.Refresh()
+                Dim lblDatatable As DataTable
+                Dim lstrTableName As String
+                lblDatatable = DirectCast(DataGridView1.DataSource, DataTable)
+                lstrTableName = ComboBox1.Text
+                ShowMessage(String.Format("开始更新{0}数据到数据库...", lstrTableName))
+                gUpdateDatabase.Import(lblDatatable, lstrTableName)
+                ShowMessage("")
+                Me.Refresh()
+                System.Threading.Thread.Sleep(1000)
+            Next
+        Finally
+            gUpdateDatabase.CloseConnection()
+        End Try
     End Sub
 End Class

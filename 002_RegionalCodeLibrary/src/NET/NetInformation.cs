@@ -89,10 +89,18 @@ namespace RegionalCodeLibrary.NET
             // The page is decoded with the system default ANSI code page, so the Chinese text
             // reads correctly only where that code page matches the page's encoding.
             StreamReader __reader = new StreamReader(__stream, System.Text.Encoding.Default);
-            string __html = __reader.ReadToEnd();
-            __reader.Close();
-            __stream.Close();
-            __client.Dispose();
+            string __html;
+            // Closed even when the read fails, so the connection is given back.
+            try
+            {
+                __html = __reader.ReadToEnd();
+            }
+            finally
+            {
+                __reader.Close();
+                __stream.Close();
+                __client.Dispose();
+            }
             MatchCollection __matchs = __r.Matches(__html);
             foreach (Match __match in __matchs)
             {
