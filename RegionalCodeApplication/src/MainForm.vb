@@ -51,9 +51,9 @@ Public Class MainForm
                 ShowMessage("本地连接无效")
                 Return lblError
             End If
-            lblError = .Ping("www.stats.gov.cn")
+            lblError = .Ping(NetConst.GOV_DEFAULT)
             If Not lblError Then
-                ShowMessage(String.Format("本机没有连接Internet或发布网址{0}无效", "http://www.stats.gov.cn/tjbz/xzqhdm/"))
+                ShowMessage(String.Format("本机没有连接Internet或发布网址{0}无效", NetConst.GOV_ADDRESS))
             End If
             Return lblError
         End With
