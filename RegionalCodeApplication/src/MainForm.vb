@@ -44,18 +44,18 @@ Public Class MainForm
     End Sub
 
     Private Function CheckNetworkIsAvailable() As Boolean
-        Dim lblError As Boolean = False
+        Dim lblAvailable As Boolean = False
         With My.Computer.Network
-            lblError = .IsAvailable
-            If Not lblError Then
+            lblAvailable = .IsAvailable
+            If Not lblAvailable Then
                 ShowMessage("本地连接无效")
-                Return lblError
+                Return lblAvailable
             End If
-            lblError = .Ping(NetConst.GOV_DEFAULT)
-            If Not lblError Then
+            lblAvailable = .Ping(NetConst.GOV_DEFAULT)
+            If Not lblAvailable Then
                 ShowMessage(String.Format("本机没有连接Internet或发布网址{0}无效", NetConst.GOV_ADDRESS))
             End If
-            Return lblError
+            Return lblAvailable
         End With
     End Function
 
@@ -74,7 +74,7 @@ Public Class MainForm
 
     Private Sub ClearEnvironment()
         ' Excel and the database updater are released only if Excel was started. A second call
-        ' does nothing. A fresh updater takes the released one's place, so the database jobs go on.
+        ' does nothing. A fresh updater takes the released one's place, so later updates still work.
         If gQueryTable Is Nothing Then Return
         gQueryTable.Close()
         gQueryTable = Nothing
@@ -84,18 +84,18 @@ Public Class MainForm
 
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
         '更新到数据库
-        Dim lblDatatable As DataTable
-        Dim lstrTableName As String
+        Dim ltblDatatable As DataTable
+        Dim lstrLastDate As String
 
         If DataGridView1.DataSource Is Nothing Then Return
-        lblDatatable = DirectCast(DataGridView1.DataSource, DataTable)
-        ' The displayed date text becomes the table name passed to Import.
-        lstrTableName = ComboBox1.Text
-        ShowMessage(String.Format("开始更新{0}数据到数据库...", lstrTableName))
+        ltblDatatable = DirectCast(DataGridView1.DataSource, DataTable)
+        ' The displayed date text is the date stamped on every imported row.
+        lstrLastDate = ComboBox1.Text
+        ShowMessage(String.Format("开始更新{0}数据到数据库...", lstrLastDate))
         With gUpdateDatabase
             .OpenConnection()
             Try
-                .Import(lblDatatable, lstrTableName)
+                .Import(ltblDatatable, lstrLastDate)
             Finally
                 .CloseConnection()
             End Try
@@ -132,12 +132,12 @@ Public Class MainForm
                 Button2.PerformClick()
                 If DataGridView1.DataSource Is Nothing Then Exit For
                 Me.Refresh()
-                Dim lblDatatable As DataTable
-                Dim lstrTableName As String
-                lblDatatable = DirectCast(DataGridView1.DataSource, DataTable)
-                lstrTableName = ComboBox1.Text
-                ShowMessage(String.Format("开始更新{0}数据到数据库...", lstrTableName))
-                gUpdateDatabase.Import(lblDatatable, lstrTableName)
+                Dim ltblDatatable As DataTable
+                Dim lstrLastDate As String
+                ltblDatatable = DirectCast(DataGridView1.DataSource, DataTable)
+                lstrLastDate = ComboBox1.Text
+                ShowMessage(String.Format("开始更新{0}数据到数据库...", lstrLastDate))
+                gUpdateDatabase.Import(ltblDatatable, lstrLastDate)
                 ShowMessage("")
                 Me.Refresh()
                 System.Threading.Thread.Sleep(1000)

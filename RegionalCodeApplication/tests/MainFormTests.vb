@@ -77,7 +77,7 @@ Public Class MainFormTests
         Assert.Equal(lstrRows, DatabaseLines().Skip(lintSent))
         Assert.Equal("消息:待命", gForm.Controls("Label1").Text)
 
-        ' After 退出Excel the database jobs go on.
+        ' After 退出Excel updating the database still works.
         ClickButton("Button3")
         lstrMessages.Clear()
         ClickButton("Button4")
