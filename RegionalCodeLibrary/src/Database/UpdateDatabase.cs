@@ -52,9 +52,8 @@ namespace RegionalCodeLibrary.Database
         public void OpenConnection()
         {
             SqlConnection __conn = gCommand.Connection;
-            if (!(__conn.State == ConnectionState.Open))
+            if (__conn.State != ConnectionState.Open)
                 __conn.Open();
-            __conn = null;
         }
 
         public void CloseConnection()
@@ -62,7 +61,6 @@ namespace RegionalCodeLibrary.Database
             SqlConnection __conn = gCommand.Connection;
             if (__conn.State == ConnectionState.Open)
                 __conn.Close();
-            __conn = null;
         }
 
         /// <summary>
@@ -81,16 +79,14 @@ namespace RegionalCodeLibrary.Database
 
         private void ImportRecord(string code, string name, string lastdate)
         {
-            SqlCommand __command = gCommand;
             // Values longer than a parameter's declared size are cut to fit by the provider: 6
             // characters for the code, 100 for the name.
-            __command.Parameters["@区划码"].Value = code;
-            __command.Parameters["@名称"].Value = name;
-            __command.Parameters["@起始日期"].Value = lastdate;
+            gCommand.Parameters["@区划码"].Value = code;
+            gCommand.Parameters["@名称"].Value = name;
+            gCommand.Parameters["@起始日期"].Value = lastdate;
             // Throws if OpenConnection was not called first. An exception stops Import part-way,
             // and rows already sent stay in the database.
-            __command.ExecuteNonQuery();
-            __command = null;
+            gCommand.ExecuteNonQuery();
 
             // Copy the delegate first, so an unsubscribe between the null check and the call
             // cannot leave a null handler.
@@ -102,17 +98,14 @@ namespace RegionalCodeLibrary.Database
         private SqlCommand GetCommand()
         {
             SqlCommand __command = new SqlCommand();
-            {
-                var withBlock = __command;
-                withBlock.Connection = new SqlConnection(Constant.CONNECTIONSTRING);
-                withBlock.CommandText = Constant.PROCEDURE_ADDRECORD;
-                withBlock.CommandType = CommandType.StoredProcedure;
-                withBlock.Parameters.Add("@区划码", SqlDbType.NChar, 6);
-                withBlock.Parameters.Add("@名称", SqlDbType.NVarChar, 100);
-                // Eight characters matches the yyyyMMdd dates produced by NetInformation, e.g.
-                // 20091231.
-                withBlock.Parameters.Add("@起始日期", SqlDbType.NChar, 8);
-            }
+            __command.Connection = new SqlConnection(Constant.CONNECTIONSTRING);
+            __command.CommandText = Constant.PROCEDURE_ADDRECORD;
+            __command.CommandType = CommandType.StoredProcedure;
+            __command.Parameters.Add("@区划码", SqlDbType.NChar, 6);
+            __command.Parameters.Add("@名称", SqlDbType.NVarChar, 100);
+            // Eight characters matches the yyyyMMdd dates produced by NetInformation, e.g.
+            // 20091231.
+            __command.Parameters.Add("@起始日期", SqlDbType.NChar, 8);
             return __command;
         }
 
