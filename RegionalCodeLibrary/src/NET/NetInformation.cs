@@ -44,14 +44,11 @@ namespace RegionalCodeLibrary.NET
         private DataTable GetUpdateInformationsTable()
         {
             DataTable __table = new DataTable("UpdateInformations");
-            {
-                var withBlock = __table;
-                withBlock.Columns.Add("Address");
-                withBlock.Columns.Add("LastDate");
-                foreach (NetUpdateInformationItem __item in gNetUpdateInformations)
-                    withBlock.Rows.Add(__item.Address, __item.LastDate);
-                withBlock.AcceptChanges();
-            }
+            __table.Columns.Add("Address");
+            __table.Columns.Add("LastDate");
+            foreach (NetUpdateInformationItem __item in gNetUpdateInformations)
+                __table.Rows.Add(__item.Address, __item.LastDate);
+            __table.AcceptChanges();
             return __table;
         }
 
@@ -82,7 +79,7 @@ namespace RegionalCodeLibrary.NET
             NetUpdateItem[] __items = new NetUpdateItem[0];
             NetUpdateItem __item;
             // Only anchors written exactly in this single-quoted, target='_blank' form whose text
-            // contains 行政区划代码 are matched. Group 1 is the relative href.
+            // contains 行政区划代码 are matched. The href group is the relative link.
             Regex __r = new Regex(@"<a href='(?<href>.*)' target='_blank' >(?<content>.*行政区划代码.*)</a>");
             WebClient __client = new WebClient();
             Stream __stream = __client.OpenRead(NetConst.GOV_ADDRESS);
@@ -101,14 +98,14 @@ namespace RegionalCodeLibrary.NET
                 __stream.Close();
                 __client.Dispose();
             }
-            MatchCollection __matchs = __r.Matches(__html);
-            foreach (Match __match in __matchs)
+            MatchCollection __matches = __r.Matches(__html);
+            foreach (Match __match in __matches)
             {
                 __item = new NetUpdateItem();
                 // The href is appended directly to the listing address, which assumes a relative
                 // link.
-                __item.Address = NetConst.GOV_ADDRESS + __match.Groups[1].Value;
-                __item.Content = __match.Groups[2].Value;
+                __item.Address = NetConst.GOV_ADDRESS + __match.Groups["href"].Value;
+                __item.Content = __match.Groups["content"].Value;
                 AppendItem(__item, ref __items);
             }
             return __items;
@@ -119,7 +116,7 @@ namespace RegionalCodeLibrary.NET
         /// </summary>
         private void AppendItem<T>(T value, ref T[] array)
         {
-            array = (T[])Microsoft.VisualBasic.CompilerServices.Utils.CopyArray((Array)array, new T[(array.Length + 1) - 1 + 1]);
+            array = (T[])Utils.CopyArray(array, new T[array.Length + 1]);
             array[array.Length - 1] = value;
         }
 
