@@ -52,24 +52,21 @@ namespace RegionalCodeLibrary.NET
             // Clears the whole sheet first so leftovers from an earlier query cannot be read as
             // rows of this one.
             NewLateBinding.LateCall(NewLateBinding.LateGet(gWorksheet, null, "Cells", new object[] { }, null, null, null), null, "Clear", new object[] { }, null, null, null, true);
-            object __sheet = gWorksheet;
-            object[] Args = new object[]{ string.Format("URL;{0}", address), NewLateBinding.LateGet(__sheet, null, "Range", new object[] { "A1" }, null, null, null) };
+            object[] Args = new object[]{ string.Format("URL;{0}", address), NewLateBinding.LateGet(gWorksheet, null, "Range", new object[] { "A1" }, null, null, null) };
             bool[] CopyBack = new bool[]{ false, true };
             gQueryTable = NewLateBinding.LateGet(NewLateBinding.LateGet(gWorksheet, null, "QueryTables", new object[] { }, null, null, null), null, "Add", Args, new string[]{ "Connection", "Destination" }, null, CopyBack);
             if (CopyBack[1])
-                NewLateBinding.LateSetComplex(__sheet, null, "Range", new object[]{ "A1", Args[1] }, null, null, true, false);
-            object __queryTable = gQueryTable;
+                NewLateBinding.LateSetComplex(gWorksheet, null, "Range", new object[]{ "A1", Args[1] }, null, null, true, false);
             // Imports only the page table at this index, not the whole page.
-            NewLateBinding.LateSet(__queryTable, null, "WebTables", new object[] { NetConst.WEBTABLE_INDEX }, null, null);
+            NewLateBinding.LateSet(gQueryTable, null, "WebTables", new object[] { NetConst.WEBTABLE_INDEX }, null, null);
             // With BackgroundQuery false, Refresh returns only after the data has landed, so the
             // cells can be read right below.
-            NewLateBinding.LateCall(__queryTable, null, "Refresh", new object[] { false }, new string[]{ "BackgroundQuery" }, null, null, true);
-            __queryTable= null;
+            NewLateBinding.LateCall(gQueryTable, null, "Refresh", new object[] { false }, new string[]{ "BackgroundQuery" }, null, null, true);
 
             // Row number of the last used cell, which bounds the scan of column A.
             int __rows = Conversions.ToInteger(NewLateBinding.LateGet(NewLateBinding.LateGet(NewLateBinding.LateGet(gWorksheet, null, "Cells", new object[] { }, null, null, null), null, "SpecialCells", new object[] { XL_CELL_TYPE_LAST_CELL }, null, null, null), null, "Row", new object[] { }, null, null, null));
             object __start = NewLateBinding.LateGet(gWorksheet, null, "Range", new object[] { "A1" }, null, null, null);
-            for (int __i = 0, __length = __rows; __i <= __length; __i++)
+            for (int __i = 0; __i <= __rows; __i++)
             {
                 // Reads column A only. Each cell is expected to hold code and name together in one
                 // text value.
@@ -103,11 +100,8 @@ namespace RegionalCodeLibrary.NET
         private DataTable GetDataTable()
         {
             DataTable __table = new DataTable("RegionalCode");
-            {
-                var withBlock = __table.Columns;
-                withBlock.Add("Code");
-                withBlock.Add("Name");
-            }
+            __table.Columns.Add("Code");
+            __table.Columns.Add("Name");
             return __table;
         }
 
